@@ -71,7 +71,7 @@ Namespace Commands
             Catch ex As Exception
                 ' A failure while logging is swallowed so nothing escapes the menu handler.
                 Try
-                    OutputWindow.WriteToGeneralOutputPane("Error showing the QDV API: " + ex.ToString())
+                    Gui.OutputWindow.WriteToGeneralOutputPane("Error showing the QDV API: " + ex.ToString())
                 Catch
                     ' ignored
                 End Try

@@ -63,7 +63,7 @@ Namespace Commands
                 System.Diagnostics.Process.Start("https://www.spreadsheetgear.com/support/help/spreadsheetgear.net.8.0/")
             Catch ex As Exception
                 Try
-                    OutputWindow.WriteToGeneralOutputPane("Error showing the SpreadSheet Gear API: " + ex.ToString())
+                    Gui.OutputWindow.WriteToGeneralOutputPane("Error showing the SpreadSheet Gear API: " + ex.ToString())
                 Catch
                     ' ignored
                 End Try

@@ -21,8 +21,8 @@ Namespace Gui
                 Throw New NullReferenceException("dte")
             End If
 
-            ' HWnd is an Integer and is widened to IntPtr to serve as the owner handle for forms.
-            mHandle = New IntPtr(dte.MainWindow.HWnd)
+            ' HWnd is already an IntPtr and serves as the owner handle for forms as it is.
+            mHandle = dte.MainWindow.HWnd
         End Sub
 
         Public Sub New(hwnd As IntPtr)
