@@ -161,20 +161,33 @@ Public Class QdvConnectorClient
 
     Friend Sub RunMacroInQdv(ByVal compiledAssemblyPath As String)
         ' The connector call runs on its own thread so a long call into QDV does not block the
-        ' caller; completion arrives through RunCompiledMacroCompleted.
+        ' caller; completion arrives through RunCompiledMacroCompleted. A failed call, as when QDV
+        ' has been closed, is written to the General output pane on the captured dispatcher.
         Dim thread As New Threading.Thread(Sub()
-                                               If Me.Connector IsNot Nothing Then
-                                                   Me.Connector.RunCompiledMacro(compiledAssemblyPath)
-                                               End If
+                                               Try
+                                                   If Me.Connector IsNot Nothing Then
+                                                       Me.Connector.RunCompiledMacro(compiledAssemblyPath)
+                                                   End If
+                                               Catch ex As Exception
+                                                   dispatcher.BeginInvoke(System.Windows.Threading.DispatcherPriority.Normal,
+                                                                          New Action(Of String)(AddressOf Gui.OutputWindow.WriteToGeneralOutputPane),
+                                                                          "Error running the QDV macro: " + ex.ToString())
+                                               End Try
                                            End Sub)
         thread.Start()
     End Sub
 
     Friend Sub SaveAndCompileMacroInQdv(projectFile As String)
         Dim thread As New Threading.Thread(Sub()
-                                               If Me.Connector IsNot Nothing Then
-                                                   Me.Connector.SaveAndCompileMacroFromVisualStudio(projectFile)
-                                               End If
+                                               Try
+                                                   If Me.Connector IsNot Nothing Then
+                                                       Me.Connector.SaveAndCompileMacroFromVisualStudio(projectFile)
+                                                   End If
+                                               Catch ex As Exception
+                                                   dispatcher.BeginInvoke(System.Windows.Threading.DispatcherPriority.Normal,
+                                                                          New Action(Of String)(AddressOf Gui.OutputWindow.WriteToGeneralOutputPane),
+                                                                          "Error saving the macro to QDV: " + ex.ToString())
+                                               End Try
                                            End Sub)
         thread.Start()
         ' Cleared as soon as the save is dispatched, without waiting for
@@ -184,9 +197,15 @@ Public Class QdvConnectorClient
 
     Friend Sub SaveMacroInQdv(projectFile As String)
         Dim thread As New Threading.Thread(Sub()
-                                               If Me.Connector IsNot Nothing Then
-                                                   Me.Connector.SaveMacroFromVisualStudio(projectFile)
-                                               End If
+                                               Try
+                                                   If Me.Connector IsNot Nothing Then
+                                                       Me.Connector.SaveMacroFromVisualStudio(projectFile)
+                                                   End If
+                                               Catch ex As Exception
+                                                   dispatcher.BeginInvoke(System.Windows.Threading.DispatcherPriority.Normal,
+                                                                          New Action(Of String)(AddressOf Gui.OutputWindow.WriteToGeneralOutputPane),
+                                                                          "Error saving the macro to QDV: " + ex.ToString())
+                                               End Try
                                            End Sub)
         thread.Start()
         anySavedMacroFileIsDirtyForQdv = False
