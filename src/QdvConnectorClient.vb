@@ -162,16 +162,14 @@ Public Class QdvConnectorClient
     Friend Sub RunMacroInQdv(ByVal compiledAssemblyPath As String)
         ' The connector call runs on its own thread so a long call into QDV does not block the
         ' caller; completion arrives through RunCompiledMacroCompleted. A failed call, as when QDV
-        ' has been closed, is written to the General output pane on the captured dispatcher.
+        ' has been closed, is reported through ReportOnDispatcher.
         Dim thread As New Threading.Thread(Sub()
                                                Try
                                                    If Me.Connector IsNot Nothing Then
                                                        Me.Connector.RunCompiledMacro(compiledAssemblyPath)
                                                    End If
                                                Catch ex As Exception
-                                                   dispatcher.BeginInvoke(System.Windows.Threading.DispatcherPriority.Normal,
-                                                                          New Action(Of String)(AddressOf Gui.OutputWindow.WriteToGeneralOutputPane),
-                                                                          "Error running the QDV macro: " + ex.ToString())
+                                                   ReportOnDispatcher("Error running the QDV macro: " + ex.ToString())
                                                End Try
                                            End Sub)
         thread.Start()
@@ -184,9 +182,7 @@ Public Class QdvConnectorClient
                                                        Me.Connector.SaveAndCompileMacroFromVisualStudio(projectFile)
                                                    End If
                                                Catch ex As Exception
-                                                   dispatcher.BeginInvoke(System.Windows.Threading.DispatcherPriority.Normal,
-                                                                          New Action(Of String)(AddressOf Gui.OutputWindow.WriteToGeneralOutputPane),
-                                                                          "Error saving the macro to QDV: " + ex.ToString())
+                                                   ReportOnDispatcher("Error saving the macro to QDV: " + ex.ToString())
                                                End Try
                                            End Sub)
         thread.Start()
@@ -202,13 +198,19 @@ Public Class QdvConnectorClient
                                                        Me.Connector.SaveMacroFromVisualStudio(projectFile)
                                                    End If
                                                Catch ex As Exception
-                                                   dispatcher.BeginInvoke(System.Windows.Threading.DispatcherPriority.Normal,
-                                                                          New Action(Of String)(AddressOf Gui.OutputWindow.WriteToGeneralOutputPane),
-                                                                          "Error saving the macro to QDV: " + ex.ToString())
+                                                   ReportOnDispatcher("Error saving the macro to QDV: " + ex.ToString())
                                                End Try
                                            End Sub)
         thread.Start()
         anySavedMacroFileIsDirtyForQdv = False
+    End Sub
+
+    ''' <summary>
+    ''' Writes a failed connector call to the General output pane on the captured dispatcher.
+    ''' </summary>
+    Private Sub ReportOnDispatcher(message As String)
+        dispatcher.BeginInvoke(System.Windows.Threading.DispatcherPriority.Normal,
+                               New Action(Of String)(AddressOf Gui.OutputWindow.WriteToGeneralOutputPane), message)
     End Sub
 
     ''' <summary>
