@@ -397,9 +397,9 @@ End Class
                 End If
                 If answer = DialogResult.Yes Then
                     Try
-                        ' Invokes command 258 of the package command set. Answering No skips this
-                        ' and the close proceeds without it.
-                        Dim commandId As New System.ComponentModel.Design.CommandID(Guids.guidQDV_MacrosVsPackageCmdSet, 258)
+                        ' Invokes the save-macro command of the package command set. Answering No skips
+                        ' this and the close proceeds without it.
+                        Dim commandId As New System.ComponentModel.Design.CommandID(Guids.guidQDV_MacrosVsPackageCmdSet, PkgCmdID.CMDID_SAVE_MACRO_TO_QDV)
                         Dim memberService = TryCast((CType(ownerPackage, IServiceProvider)).GetService(GetType(System.ComponentModel.Design.IMenuCommandService)), MsVsShell.OleMenuCommandService)
                         ' Any exception while invoking the command is ignored, and the project
                         ' close continues.

@@ -20,7 +20,7 @@ Namespace Commands
 
         Public Overrides ReadOnly Property Id As Integer
             Get
-                Return Convert.ToInt32(PkgCmdID.ID_QdvTopLevelMenu)
+                Return PkgCmdID.ID_QdvTopLevelMenu
             End Get
         End Property
 

@@ -23,7 +23,7 @@ Namespace Commands
 
         Public Overrides ReadOnly Property Id As Integer
             Get
-                Return Convert.ToInt32(PkgCmdID.CMDID_RUN_QDV_MACRO)
+                Return PkgCmdID.CMDID_RUN_QDV_MACRO
             End Get
         End Property
 

@@ -14,7 +14,7 @@ Namespace Commands
 
         Public Overrides ReadOnly Property Id As Integer
             Get
-                Return Convert.ToInt32(PkgCmdID.CMDID_SAVE_MACRO_TO_QDV)
+                Return PkgCmdID.CMDID_SAVE_MACRO_TO_QDV
             End Get
         End Property
 

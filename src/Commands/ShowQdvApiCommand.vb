@@ -34,7 +34,7 @@ Namespace Commands
             Get
                 ' The base constructor registers this id with the Guid above as the menu
                 ' CommandID, so it must stay distinct within the command set.
-                Return Convert.ToInt32(259UI)
+                Return PkgCmdID.CMDID_SHOW_QDV_API
             End Get
         End Property
 

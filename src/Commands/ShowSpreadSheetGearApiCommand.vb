@@ -30,9 +30,9 @@ Namespace Commands
 
         Public Overrides ReadOnly Property Id As Integer
             Get
-                ' Id 260 sits next to 259 of the help command in the same command set; the two ids
-                ' must not collide.
-                Return Convert.ToInt32(260UI)
+                ' This id sits next to the help command's in the same command set; the two ids must
+                ' not collide.
+                Return PkgCmdID.CMDID_SHOW_SPREADSHEETGEAR_API
             End Get
         End Property
 
