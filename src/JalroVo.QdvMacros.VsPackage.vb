@@ -91,9 +91,8 @@ Public Class RunningDocumentTableHandler
                     End If
                 End Try
             End If
-        Catch caughtException As Exception
+        Catch ex As Exception
             ' Ignore exceptions - because we do not want to break the flow of Visual Studio.
-            Dim dummy = caughtException
         End Try
         ' Reached when GetDocumentInfo fails or anything throws; the document is then treated as
         ' not belonging or not dirty.
@@ -196,9 +195,8 @@ Public Class RunningDocumentTableHandler
                     End If
                 Next
             End While
-        Catch caughtException As Exception
+        Catch ex As Exception
             ' Ignore exceptions - because we do not want to break the flow of Visual Studio.
-            Dim dummy = caughtException
         End Try
         Return dirtyFiles
     End Function
@@ -227,9 +225,8 @@ Public Class RunningDocumentTableHandler
                     RaiseEvent BeforeDirtyFileInMacroSaved(Me, New EventArgs())
                 End If
             End If
-        Catch caughtException As Exception
+        Catch ex As Exception
             ' Ignore exceptions - because we do not want to break the flow of Visual Studio.
-            Dim dummy = caughtException
         End Try
         ' S_OK is returned on every path, including exceptions, so a save is never blocked by this
         ' handler.
@@ -404,9 +401,8 @@ End Class
                         ' Any exception while invoking the command is ignored, and the project
                         ' close continues.
                         memberService.GlobalInvoke(commandId)
-                    Catch caughtException As Exception
+                    Catch ex As Exception
                         ' Ignore exceptions - because we do not want to break the flow of Visual Studio.
-                        Dim dummy = caughtException
                     End Try
                 End If
             End If
