@@ -397,10 +397,10 @@ End Class
                         ' Invokes the save-macro command of the package command set. Answering No skips
                         ' this and the close proceeds without it.
                         Dim commandId As New System.ComponentModel.Design.CommandID(Guids.guidQDV_MacrosVsPackageCmdSet, PkgCmdID.CMDID_SAVE_MACRO_TO_QDV)
-                        Dim memberService = TryCast((CType(ownerPackage, IServiceProvider)).GetService(GetType(System.ComponentModel.Design.IMenuCommandService)), MsVsShell.OleMenuCommandService)
+                        Dim menuCommandService = TryCast(CType(ownerPackage, IServiceProvider).GetService(GetType(System.ComponentModel.Design.IMenuCommandService)), MsVsShell.OleMenuCommandService)
                         ' Any exception while invoking the command is ignored, and the project
                         ' close continues.
-                        memberService.GlobalInvoke(commandId)
+                        menuCommandService.GlobalInvoke(commandId)
                     Catch ex As Exception
                         ' Ignore exceptions - because we do not want to break the flow of Visual Studio.
                     End Try

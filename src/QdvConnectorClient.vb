@@ -110,12 +110,12 @@ Public Class QdvConnectorClient
     End Function
 
     Friend Sub AttachDebuggerToQdv()
-        Dim m_appobject As DTE2 = TryCast(Microsoft.VisualStudio.Shell.Package.GetGlobalService(
+        Dim dte As DTE2 = TryCast(Microsoft.VisualStudio.Shell.Package.GetGlobalService(
             GetType(Microsoft.VisualStudio.Shell.Interop.SDTE)), DTE2)
-        If m_appobject Is Nothing Then Return
+        If dte Is Nothing Then Return
         Dim qdvProcessId As Integer = Me.QdvProcessId
         Dim objProcess As Process2 = Nothing
-        For Each p As Process In m_appobject.Debugger.LocalProcesses
+        For Each p As Process In dte.Debugger.LocalProcesses
             If p.ProcessID = qdvProcessId Then
                 objProcess = DirectCast(p, Process2)
                 Exit For
@@ -139,12 +139,12 @@ Public Class QdvConnectorClient
     End Sub
 
     Friend Sub DetachDebuggerFromQdv()
-        Dim m_appobject As DTE2 = TryCast(Microsoft.VisualStudio.Shell.Package.GetGlobalService(
+        Dim dte As DTE2 = TryCast(Microsoft.VisualStudio.Shell.Package.GetGlobalService(
             GetType(Microsoft.VisualStudio.Shell.Interop.SDTE)), DTE2)
-        If m_appobject Is Nothing Then Return
+        If dte Is Nothing Then Return
         Dim qdvProcessId As Integer = Me.QdvProcessId
         Dim objProcess As Process2 = Nothing
-        For Each p As Process In m_appobject.Debugger.LocalProcesses
+        For Each p As Process In dte.Debugger.LocalProcesses
             If p.ProcessID = qdvProcessId Then
                 objProcess = DirectCast(p, Process2)
                 Exit For

@@ -41,8 +41,8 @@ Namespace Commands
             If mcs IsNot Nothing Then
                 ' This Guid and Id pair must match an entry in the command table, or the menu item
                 ' never shows.
-                Dim nextCommandIdCommandId As New CommandID(Guid, Id)
-                Dim menuItem As New OleMenuCommand(AddressOf ExecuteCommandCallback, nextCommandIdCommandId)
+                Dim menuCommandId As New CommandID(Guid, Id)
+                Dim menuItem As New OleMenuCommand(AddressOf ExecuteCommandCallback, menuCommandId)
                 ' The status handler runs each time the menu is displayed, so visibility is
                 ' re-evaluated every time.
                 AddHandler menuItem.BeforeQueryStatus, AddressOf BeforeQueryStatusCallback

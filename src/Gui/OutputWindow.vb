@@ -11,18 +11,18 @@ Namespace Gui
         ''' </summary>
         ''' <param name="message">The message to write.</param>
         Public Shared Sub WriteToGeneralOutputPane(message As String)
-            Dim dte As IVsOutputWindow = TryCast(Package.GetGlobalService(GetType(SVsOutputWindow)), IVsOutputWindow)
-            If dte IsNot Nothing Then
-                Dim windowGuid As Guid = VSConstants.GUID_OutWindowGeneralPane
+            Dim outputWindowService As IVsOutputWindow = TryCast(Package.GetGlobalService(GetType(SVsOutputWindow)), IVsOutputWindow)
+            If outputWindowService IsNot Nothing Then
+                Dim paneGuid As Guid = VSConstants.GUID_OutWindowGeneralPane
                 Dim pane As IVsOutputWindowPane = Nothing
 
                 ' The General pane may not exist yet, so it is created and fetched again, and
                 ' writing is skipped silently if that still fails.
-                If ErrorHandler.Failed(dte.GetPane(windowGuid, pane)) OrElse pane Is Nothing Then
+                If ErrorHandler.Failed(outputWindowService.GetPane(paneGuid, pane)) OrElse pane Is Nothing Then
                     ' 1 makes the pane initially visible; 0 keeps it from being cleared when the
                     ' solution closes.
-                    dte.CreatePane(windowGuid, "General", 1, 0)
-                    If ErrorHandler.Failed(dte.GetPane(windowGuid, pane)) OrElse pane Is Nothing Then
+                    outputWindowService.CreatePane(paneGuid, "General", 1, 0)
+                    If ErrorHandler.Failed(outputWindowService.GetPane(paneGuid, pane)) OrElse pane Is Nothing Then
                         Return
                     End If
                 End If
