@@ -12,7 +12,7 @@ Friend Class DteInitializer
     ''' The shell reports the zombie property as True while it is still starting; a change to
     ''' False means the environment is ready.
     ''' </summary>
-    Const VSSPROPID_Zombie As Integer = -9014
+    Const VSSPROPID_Zombie As Integer = __VSSPROPID.VSSPROPID_Zombie
 
     Private ReadOnly shellService As IVsShell
     Private cookie As UInteger

@@ -3,7 +3,7 @@ Imports Microsoft.VisualStudio.Shell.Interop
 
 Public Class DteInitializerTests
 
-    Private Const VSSPROPID_Zombie As Integer = -9014
+    Private Const VSSPROPID_Zombie As Integer = __VSSPROPID.VSSPROPID_Zombie
 
     ''' <summary>
     ''' The test's own shell: it hands out a cookie and notifies its sink until it is unadvised.
