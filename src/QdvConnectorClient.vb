@@ -123,7 +123,7 @@ Public Class QdvConnectorClient
         Next
         If objProcess Is Nothing Then
             Gui.Dialogs.ShowMessageBox(
-                $"The compiled macro couldn't be executed: It seems like the QDV application that opened the current instance of Visual " &
+                "The compiled macro couldn't be executed: It seems like the QDV application that opened the current instance of Visual " &
                 "Studio has been closed.", "Error running the QDV macro",
                 System.Windows.Forms.MessageBoxButtons.OK, System.Windows.Forms.MessageBoxIcon.Error)
             Return
